@@ -723,7 +723,7 @@ Public Class HMapSkatInt
                                                   Optional ByVal GroupID As Integer = -1, Optional ByVal setZoneEnd As Boolean = False) As BlockReference
                 ' This overload passes no status object, so the group block name is used without a
                 ' status suffix.
-                Return drawGroupBlRef2(AcadDoc, TrAct, ModSp, GroupBlockname, VzBlRef, GroupBlRef, GroupBlRef_ZoneEnd, Nothing, GroupID, False)
+                Return drawGroupBlRef2(AcadDoc, TrAct, ModSp, GroupBlockname, VzBlRef, GroupBlRef, GroupBlRef_ZoneEnd, Nothing, GroupID, setZoneEnd)
             End Function
 
             ''' <summary>

@@ -117,7 +117,7 @@ Public Class HMapVerkDBMain
 
         ' Case-insensitive prefix test; names without the prefix come back unchanged. A Nothing
         ' argument throws on ToUpper.
-        If DirName.ToUpper.StartsWith("<ISHACADAPPSPATH>") Then
+        If DirName.ToUpper.StartsWith("<TORTERIOACADAPPSPATH>") Then
             ' Mid is 1-based: start Length+1 keeps the text after the first Length characters.
             ' Length+2 also drops the next one, because the base path already ends with a
             ' backslash.
