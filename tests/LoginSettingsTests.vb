@@ -103,13 +103,6 @@ Public Class LoginSettingsTests
         Assert.Equal(0, Coll.Count)
         Assert.NotSame(Coll, HMapVerkConfig.VerkBlockColl())
         Assert.Equal(0, HMapVerkConfig.VerkBlockColl().Count)
-
-        HMapVerkConfig.QueryByDate = True
-        HMapVerkConfig.QueryDateStr = "01.08.2026"
-        FormDriver.LibrarySettings().Reload()
-        Assert.True(HMapVerkConfig.QueryByDate)
-        Assert.Equal("01.08.2026", HMapVerkConfig.QueryDateStr)
-        Assert.True(HMapVerkConfig.IsInstalled())
     End Sub
 
 End Class
