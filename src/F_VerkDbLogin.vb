@@ -4,8 +4,8 @@ Public Class F_VerkDbLogin
     ''' </summary>
     Public DialogIsCancelled As Boolean = True
     ''' <summary>
-    ''' Each read shows a message box for every check that fails. The user name must be non-empty
-    ''' without trimming. The log level must be non-blank.
+    ''' Each read shows a message box for the first check that fails. The user name must be
+    ''' non-empty without trimming. The log level must be non-blank.
     ''' </summary>
     Public ReadOnly Property DialogResultOK() As Boolean
         Get
@@ -18,7 +18,7 @@ Public Class F_VerkDbLogin
             End If
             If DialogResultOK = True AndAlso TXT_DbLogLevel.Text.Trim.Length > 0 Then
                 DialogResultOK = True
-            Else
+            ElseIf DialogResultOK = True Then
                 DialogResultOK = False
                 MsgBox("Kein Logging-Level angegeben, Abbruch", MsgBoxStyle.Critical)
             End If

@@ -586,7 +586,7 @@ Public Class HMapSkatInt
                                         ' Empty TXT attributes at the end are skipped until the
                                         ' first filled one is found. Empty lines between filled
                                         ' lines are kept.
-                                        For i As Integer = 19 To 10 Step -1
+                                        For i As Integer = 19 To 2 Step -1
                                             Dim TmpStr As String = BlockRefGetAttValue(TrAct, BlRef.AttributeCollection, "TXT" & i.ToString)
                                             If (TmpStr Is Nothing OrElse TmpStr.Trim.Length <= 0) AndAlso Not TmpVal.Length > 0 Then
                                                 'leere, endständige Einträge unterdrücken
