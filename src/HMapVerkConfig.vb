@@ -35,9 +35,8 @@ Public Shared Property UserSpecVZ() As String
         UserSpecVZ = My.Settings.HMapVerkDB_UserSpecVZ
     End Get
     Set(ByVal value As String)
-        Dim pValueH As String = value
-        My.Settings.HMapVerkDB_UserSpecVZ() = value
-        If My.Computer.FileSystem.DirectoryExists((pValueH)) = False Then
+        My.Settings.HMapVerkDB_UserSpecVZ = value
+        If My.Computer.FileSystem.DirectoryExists(value) = False Then
             MsgBox("angegebenes Verzeichnis existiert nicht")
         End If
 
@@ -163,16 +162,16 @@ End Property
 Private Shared pTORTERIOAcadAppsPath As String = ""
 Public Shared Function TORTERIOAcadAppsPath() As String
     If pTORTERIOAcadAppsPath.Length = 0 Then
-        Dim pPath As String
-        Dim pPath1 As String
-        Dim pPath2 As String
+        Dim aAssemblyFile As String
+        Dim aAssemblyDir As String
+        Dim aParentDir As String
         ' The result is the parent of the assembly's folder, with a trailing backslash. For
         ' example, "C:\A\B\x.dll" gives "C:\A\B" and then "C:\A\". The path needs at least two
         ' backslashes, because otherwise LastIndexOf returns -1 and Left throws.
-        pPath = System.Reflection.Assembly.GetExecutingAssembly.Location
-        pPath1 = Left(pPath, pPath.LastIndexOf("\"))
-        pPath2 = Left(pPath1, pPath1.LastIndexOf("\"))
-        pTORTERIOAcadAppsPath = pPath2 + "\"
+        aAssemblyFile = System.Reflection.Assembly.GetExecutingAssembly.Location
+        aAssemblyDir = Left(aAssemblyFile, aAssemblyFile.LastIndexOf("\"))
+        aParentDir = Left(aAssemblyDir, aAssemblyDir.LastIndexOf("\"))
+        pTORTERIOAcadAppsPath = aParentDir + "\"
     End If
 
     Return pTORTERIOAcadAppsPath
