@@ -677,8 +677,8 @@ Public Class HMapSkatInt
                         ' The background margin uses VzBackGroundSizeAdd, not VzGroupSizeAdd. At
                         ' scale 1000 the margin is 0.05, so extents of 4 x 3 give (4.05, 3.05, 1)
                         ' * 1.01.
-                        Dim VzGroupSizeAdd_im_Mstab As Double = VzBackGroundSizeAdd * CurrentDwgScale / 1000
-                        Dim BlInsertScale As Scale3d = New Scale3d(Math.Abs(ExtSize.MaxPoint.X - ExtSize.MinPoint.X) + VzGroupSizeAdd_im_Mstab, Math.Abs(ExtSize.MaxPoint.Y - ExtSize.MinPoint.Y) + VzGroupSizeAdd_im_Mstab, 1) * 1.01
+                        Dim VzBackGroundSizeAdd_im_Mstab As Double = VzBackGroundSizeAdd * CurrentDwgScale / 1000
+                        Dim BlInsertScale As Scale3d = New Scale3d(Math.Abs(ExtSize.MaxPoint.X - ExtSize.MinPoint.X) + VzBackGroundSizeAdd_im_Mstab, Math.Abs(ExtSize.MaxPoint.Y - ExtSize.MinPoint.Y) + VzBackGroundSizeAdd_im_Mstab, 1) * 1.01
                         Dim TmpBlId As ObjectId = BlockRefInsert(TrAct, AcadDoc, ModSp, BlRefFullName, BlInsertPosition, LayerID,
                                                                  BlInsertScale, 0, True, MsgTypes.Err)
                         If TmpBlId.IsValid Then
@@ -773,7 +773,6 @@ Public Class HMapSkatInt
                     VzBlRef_unscaled_isOpen = True
                     Dim TmpVzBlRef As New BlockReference(VzBlRef_unscaled.Position, VzBlRef_unscaled.BlockTableRecord)
                     TmpVzBlRef.ScaleFactors = VzBlRef_unscaled.ScaleFactors
-                    Dim FlScale As Double = 1
                     Dim ExtSize As Extents3d = getAcadOrigExtents3D(TmpVzBlRef)
                     TmpVzBlRef.Dispose()
 
