@@ -122,9 +122,9 @@ Public Class HMapVerkDBMain
             ' Length+2 also drops the next one, because the base path already ends with a
             ' backslash.
             If My.Settings.TORTERIOAcadAppsPath.EndsWith("\") Then
-                Return My.Settings.TORTERIOAcadAppsPath & Mid(DirName, "<TORTERIOAcadAppsBase>".Length + 2)
+                Return My.Settings.TORTERIOAcadAppsPath & Mid(DirName, "<TORTERIOAcadAppsPath>".Length + 2)
             Else
-                Return My.Settings.TORTERIOAcadAppsPath & Mid(DirName, "<TORTERIOAcadAppsBase>".Length + 1)
+                Return My.Settings.TORTERIOAcadAppsPath & Mid(DirName, "<TORTERIOAcadAppsPath>".Length + 1)
             End If
         Else
             Return DirName
