@@ -1,7 +1,5 @@
 Imports TORTERIO.TORTERIOTools
-Imports System.IO
 Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Imports System.Runtime.InteropServices
 Imports TORTERIO.TORTERIOAcadConn.TORTERIOAcConn

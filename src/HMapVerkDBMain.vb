@@ -1,9 +1,4 @@
 Imports TORTERIO.TORTERIOTools.TORTERIOMessaging
-Imports Autodesk.AutoCAD.EditorInput
-Imports Autodesk.AutoCAD.ApplicationServices
-Imports Autodesk.AutoCAD.Geometry
-Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.Runtime
 Public Class HMapVerkDBMain
 
     Private Shared pHMapSkatInt As HMapSkatInt = Nothing
